@@ -121,7 +121,7 @@ Public Class DownLoadFile
             System.IO.Directory.CreateDirectory(sFilePath)
         End If
         Using oStream As FileStream = System.IO.File.Create(sUnZipPath)
-            ICSharpCode.SharpZipLib.BZip2.BZip2.Decompress(oSteam, oStream)
+            ICSharpCode.SharpZipLib.BZip2.BZip2.Decompress(oSteam, oStream, True)
             oStream.Close()
         End Using
 
