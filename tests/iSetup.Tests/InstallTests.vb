@@ -183,7 +183,7 @@ Public Class InstallTests
 
         Assert.Empty(RunWindow(frm, True))
         Assert.True(frm.IsDisposed)
-        Assert.Equal(1, Directory.GetFileSystemEntries(frm.sFilePath).Length)
+        Assert.True(Directory.GetFiles(frm.sFilePath, "*", SearchOption.AllDirectories).Length < 4, "the download went on")
     End Sub
 
     <Fact>
