@@ -14,7 +14,7 @@ Public Class BrandingAndMachineTests
 
     <Fact>
     Public Sub OEMBrandingIsReadForTheCallersOEMID()
-        Dim sPath As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Dim sPath As String = StubServer.NewFolder()
         Using oWriter As New ResourceWriter(Path.Combine(sPath, "OFile.dll"))
             oWriter.AddResource("JEnName7", "Acme")
             oWriter.AddResource("JShortName7", "acme")
