@@ -66,6 +66,7 @@ Public Class DownLoadStatus
         If Me.ClientRectangle <> r Then
             Dim Brush As New System.Drawing.Drawing2D.LinearGradientBrush(Me.ClientRectangle, Color.FromArgb(252, 252, 254), Color.FromArgb(236, 233, 216), 45)
             e.Graphics.FillRectangle(Brush, Me.ClientRectangle)
+            Brush.Dispose()
         End If
     End Sub
     Private Sub btnStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStop.Click
@@ -108,7 +109,7 @@ Public Class DownLoadStatus
                 If File.Exists(sFilePath & "\Caspol.exe") Then
                     Dim myprocess As New Process
                     myprocess.StartInfo = New _
-                        ProcessStartInfo(sFilePath & "\caspol.exe", " -q -u -ag All_Code -url " & sFilePath & "\ExcelWorkbook.dll FullTrust -n myExcelApp")
+                        ProcessStartInfo(sFilePath & "\caspol.exe", " -q -u -ag All_Code -url """ & sFilePath & "\ExcelWorkbook.dll"" FullTrust -n myExcelApp")
                     myprocess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                     myprocess.Start()
                 End If
@@ -224,14 +225,27 @@ Public Class DownLoadStatus
             If bUpdate = True Then
                 Dim dir As New DirectoryInfo(sFilePath + "\Upgrade")
                 If dir.Exists Then
-                    Dim fiarr As FileInfo() = dir.GetFiles()
+                    Dim fiarr As FileInfo() = dir.GetFiles("*", SearchOption.AllDirectories)
                     Dim fri As FileInfo
+                    Dim bCopied As Boolean = True
                     For Each fri In fiarr
                         Try
-                            fri.CopyTo(sFilePath + "\" + fri.Name, True)
+                            Directory.CreateDirectory(sFilePath + fri.DirectoryName.Substring(dir.FullName.Length))
+                            fri.CopyTo(sFilePath + fri.FullName.Substring(dir.FullName.Length), True)
                         Catch ex As Exception
+                            bCopied = False
                         End Try
                     Next fri
+                    If bCopied = False Then
+                        If iEnID = 0 Then
+                            MsgBox("文件更新失败!", MsgBoxStyle.Information, "提示")
+                        Else
+                            MsgBox("File update failure!", MsgBoxStyle.Information, "prompt")
+                        End If
+
+                        Me.Close()
+                        Exit Sub
+                    End If
                     dir.Delete(True)
                 End If
             End If

@@ -24,9 +24,11 @@ Public Class StatusForm
         ' A zero-size client area makes the gradient brush constructor throw, so painting is
         ' skipped.
         If Not (Me.ClientRectangle = re) Then
-            e.Graphics.FillRectangle(New System.Drawing.Drawing2D.LinearGradientBrush(Me.ClientRectangle, _
+            Using Brush As New System.Drawing.Drawing2D.LinearGradientBrush(Me.ClientRectangle, _
                                     Color.FromArgb(252, 252, 254), Color.FromArgb(236, 233, 216), _
-                                    45.0F), Me.ClientRectangle)
+                                    45.0F)
+                e.Graphics.FillRectangle(Brush, Me.ClientRectangle)
+            End Using
         End If
     End Sub
 

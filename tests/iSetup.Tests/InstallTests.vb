@@ -120,8 +120,22 @@ Public Class InstallTests
         Assert.Equal({"File update success!"}, RunWindow(frm))
         Assert.Equal("new pos", File.ReadAllText(Path.Combine(frm.sFilePath, "TSPOS.EXE")))
         Assert.Equal(ServedFile("Big.dll"), File.ReadAllBytes(Path.Combine(frm.sFilePath, "Big.dll")))
+        Assert.Equal("<para/>", File.ReadAllText(Path.Combine(frm.sFilePath, "Data", "Para.xml")))
         Assert.False(Directory.Exists(Path.Combine(frm.sFilePath, "Upgrade")))
         Assert.True(File.Exists(Path.Combine(oServer.sDesktop, "TallaZo ACC.NET Online Trial.Lnk")))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateModeKeepsUpgradeAndFailsWhenAFileCannotBeCopied()
+        Dim frm As DownLoadStatus = NewWindow(80013, "")
+        frm.bUpdate = True
+        File.WriteAllText(Path.Combine(frm.sFilePath, "TSPOS.EXE"), "old pos")
+
+        Using New FileStream(Path.Combine(frm.sFilePath, "TSPOS.EXE"), FileMode.Open, FileAccess.Read, FileShare.None)
+            Assert.Equal({"File update failure!"}, RunWindow(frm))
+        End Using
+        Assert.Equal("new pos", File.ReadAllText(Path.Combine(frm.sFilePath, "Upgrade", "TSPOS.EXE")))
+        Assert.False(File.Exists(Path.Combine(oServer.sDesktop, "TallaZo ACC.NET.Lnk")))
     End Sub
 
     <Fact>
