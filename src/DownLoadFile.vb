@@ -4,13 +4,12 @@ Imports System.Resources
 Imports System.Data
 Imports TDownLoad
 Imports ICSharpCode
-Imports GlobAppPath = System.Environment
 
 
 Public Class DownLoadFile
 
 
-    Private Shared objTransDownLoad As tdownload.TransDownLoad = Nothing
+    Private Shared objTransDownLoad As TDownLoad.TransDownLoad = Nothing
 
     Public Declare Function PGetMachineCode Lib "TSSetup.dll" (ByVal iCode As Integer, ByVal iCase As Integer) As Integer
 
@@ -21,13 +20,7 @@ Public Class DownLoadFile
     End Sub
 
     Public Function PChkConnect() As Boolean
-        Dim iReturn As Boolean = False
-
-        iReturn = objTransDownLoad.PChkConnect()
-
-        Return iReturn
-
-        '------------結束--------------------
+        Return objTransDownLoad.PChkConnect()
     End Function
 
     Public Function PRecStreamAndZipFile(ByVal iFunctionID As Integer, ByVal sFilePath As String, ByVal sFileName As String, Optional ByVal bUpdate As Boolean = False) As Integer
@@ -89,9 +82,9 @@ Public Class DownLoadFile
         s.Close()
     End Sub
 
-    Private Sub PUnZipSharpZipFile(ByVal sFilePath As String, ByVal oSteam As Stream, ByVal sFileName As String)
+    Private Sub PUnZipSharpZipFile(ByVal sFilePath As String, ByVal oZipStream As Stream, ByVal sFileName As String)
         '解壓縮
-        Dim oZipInputStream As New ICSharpCode.SharpZipLib.Zip.ZipInputStream(oSteam)
+        Dim oZipInputStream As New ICSharpCode.SharpZipLib.Zip.ZipInputStream(oZipStream)
         Dim theEntry As ICSharpCode.SharpZipLib.Zip.ZipEntry = oZipInputStream.GetNextEntry()
 
         Do While Not IsNothing(theEntry)
@@ -114,14 +107,14 @@ Public Class DownLoadFile
         Loop
         oZipInputStream.Close()
     End Sub
-    Private Sub PUnBZip2SharpZipFile(ByVal sFilePath As String, ByVal oSteam As Stream, ByVal sFileName As String, Optional ByVal bUpdate As Boolean = False)
+    Private Sub PUnBZip2SharpZipFile(ByVal sFilePath As String, ByVal oZipStream As Stream, ByVal sFileName As String, Optional ByVal bUpdate As Boolean = False)
         Dim sUnZipPath As String = sFilePath & IIf(bUpdate, "\Upgrade\", "\") & sFileName
         sFilePath = sUnZipPath.Substring(0, sUnZipPath.LastIndexOf("\"))
         If Not System.IO.Directory.Exists(sFilePath) Then
             System.IO.Directory.CreateDirectory(sFilePath)
         End If
         Using oStream As FileStream = System.IO.File.Create(sUnZipPath)
-            ICSharpCode.SharpZipLib.BZip2.BZip2.Decompress(oSteam, oStream, True)
+            ICSharpCode.SharpZipLib.BZip2.BZip2.Decompress(oZipStream, oStream, True)
             oStream.Close()
         End Using
 
