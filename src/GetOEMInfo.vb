@@ -35,9 +35,9 @@ Public Class GetOEMInfo
             Return txt
         End Try
     End Function
-    Public Shared Sub PIsVisible(ByRef oCorl As Control)
+    Public Shared Sub PIsVisible(ByRef oControl As Control)
         If iOEMID <> 0 Then
-            oCorl.Visible = False
+            oControl.Visible = False
         End If
 
 
