@@ -62,8 +62,7 @@ Public Class DownLoadStatus
 
     End Sub
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim r As New Rectangle(0, 0, 0, 0)
-        If Me.ClientRectangle <> r Then
+        If Me.ClientRectangle <> Rectangle.Empty Then
             Dim Brush As New System.Drawing.Drawing2D.LinearGradientBrush(Me.ClientRectangle, Color.FromArgb(252, 252, 254), Color.FromArgb(236, 233, 216), 45)
             e.Graphics.FillRectangle(Brush, Me.ClientRectangle)
             Brush.Dispose()
@@ -168,9 +167,9 @@ Public Class DownLoadStatus
         shortcut.Description = sName
         ' Icon的路径
         If Not GetOEMInfo.iOEMID = 0 Then
-            Dim sicoicon As Icon = CType(GetOEMInfo.PGetOEMInfo("JServerIco"), Icon)
+            Dim oServerIcon As Icon = CType(GetOEMInfo.PGetOEMInfo("JServerIco"), Icon)
             Dim fs As New FileStream(sPath & "\SoftIcon.ico", FileMode.Create)
-            sicoicon.Save(fs)
+            oServerIcon.Save(fs)
             fs.Flush()
             fs.Close()
             shortcut.IconLocation = sPath & "\SoftIcon.ico"

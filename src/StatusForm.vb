@@ -20,10 +20,9 @@ Public Class StatusForm
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim re As New Rectangle(0, 0, 0, 0)
         ' A zero-size client area makes the gradient brush constructor throw, so painting is
         ' skipped.
-        If Not (Me.ClientRectangle = re) Then
+        If Not (Me.ClientRectangle = Rectangle.Empty) Then
             Using Brush As New System.Drawing.Drawing2D.LinearGradientBrush(Me.ClientRectangle, _
                                     Color.FromArgb(252, 252, 254), Color.FromArgb(236, 233, 216), _
                                     45.0F)
